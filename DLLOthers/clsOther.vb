@@ -1,0 +1,3 @@
+Public Class clsOther
+
+End Class
