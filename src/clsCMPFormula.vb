@@ -21,7 +21,7 @@ Public Class clsCMPFormula
     ''' the stroke/pinyin path.
     ''' </summary>
     Dim msLang As String = "tc"
-    Dim miGuard As String = 0
+    Dim miGuard As Integer = 0
 
     Public Sub New(ByVal psLang As String, ByVal piGuard As Integer)
         msLang = psLang
