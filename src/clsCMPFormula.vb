@@ -14,7 +14,7 @@ Public Class clsCMPFormula
     Dim db As New DLL_Connection.clsDB
 
     Dim encryptKey As String = "<encryption-key>"
-    Dim cSelectForeColor As System.Drawing.Color = Color.LightSalmon
+    Dim cSelectForeColor As Color = Color.LightSalmon
 
     ''' <summary>
     ''' The constructor always overwrites this. Only "en" changes filtering; any other value takes
